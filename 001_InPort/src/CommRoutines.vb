@@ -60,10 +60,10 @@ Module CommRoutines
         End Try
     End Function
     Friend Sub EnableWait()
-
+        Cursor.Current = Cursors.WaitCursor
     End Sub
     Friend Sub DisableWait()
-
+        Cursor.Current = Cursors.Default
     End Sub
     Friend Function connReqCals() As Boolean
         Try

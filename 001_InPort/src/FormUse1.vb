@@ -39,6 +39,32 @@ Public Class FormUse1
         Dim strAlterTable As String = "alter table Calibration add LastCalMessage DateTime"
         commExec(strAlterTable)
         saveCals()
+        checkCalDate()
+    End Sub
+
+    ''' <summary>
+    ''' Takes the probe's reply to "C", the calibration frame of 116 bytes, words big-endian:
+    ''' 0 "C"; 1-2 probe number; 3 units, M or E; 4-5 day, 6-7 month, 8-9 year of calibration;
+    ''' 10-11 samples; 12-35 AP0-AP5, 36-59 BP0-BP5, 60-83 AC0-AC5, 84-107 BC0-BC5, four bytes
+    ''' each as getFromHiLoMed reads them; 108-111 A0Offset, 112-115 B0Offset, as
+    ''' get4BytesFromInput reads them. Later frames are the readings, for FormUse2 alone.
+    ''' </summary>
+    Private Sub calsHandler(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs)
+        Dim ba(115) As Byte
+        If sPort.BytesToRead < ba.Length Then Exit Sub
+        RemoveHandler sPort.DataReceived, AddressOf calsHandler
+        sPort.Read(ba, 0, ba.Length)
+        cProbe = getWordFromString2(ba, 1)
+        cUnits = Chr(ba(3))
+        cCalDate = New Date(getWordFromString2(ba, 8), getWordFromString2(ba, 6), getWordFromString2(ba, 4))
+        intSamples = getWordFromString2(ba, 10)
+        AP0 = getFromHiLoMed(ba, 12) : AP1 = getFromHiLoMed(ba, 16) : AP2 = getFromHiLoMed(ba, 20) : AP3 = getFromHiLoMed(ba, 24) : AP4 = getFromHiLoMed(ba, 28) : AP5 = getFromHiLoMed(ba, 32)
+        BP0 = getFromHiLoMed(ba, 36) : BP1 = getFromHiLoMed(ba, 40) : BP2 = getFromHiLoMed(ba, 44) : BP3 = getFromHiLoMed(ba, 48) : BP4 = getFromHiLoMed(ba, 52) : BP5 = getFromHiLoMed(ba, 56)
+        AC0 = getFromHiLoMed(ba, 60) : AC1 = getFromHiLoMed(ba, 64) : AC2 = getFromHiLoMed(ba, 68) : AC3 = getFromHiLoMed(ba, 72) : AC4 = getFromHiLoMed(ba, 76) : AC5 = getFromHiLoMed(ba, 80)
+        BC0 = getFromHiLoMed(ba, 84) : BC1 = getFromHiLoMed(ba, 88) : BC2 = getFromHiLoMed(ba, 92) : BC3 = getFromHiLoMed(ba, 96) : BC4 = getFromHiLoMed(ba, 100) : BC5 = getFromHiLoMed(ba, 104)
+        A0Offset = get4BytesFromInput(ba, 108)
+        B0Offset = get4BytesFromInput(ba, 112)
+        Label3.Invoke(New EventHandler(AddressOf guiUpdate))
     End Sub
 
     Private Sub contactProbe()

@@ -39,6 +39,9 @@ Public Class FormUse2
     Friend blnLowShown As Boolean = False
     Friend blnVERYLowShown As Boolean = False
     Friend sngBattery As Single
+    ' Single-axis probes have no B channel: zero tilt (32767 counts) and AC0 stand in for it.
+    Dim dummyVolt As Double = convToVolts(32767)
+    Dim dummyCoeff As Double = 0
 
     Public Sub New()
         MyBase.New()
@@ -199,9 +202,9 @@ Public Class FormUse2
                     End If
                     ' Spins on Timer to keep the shown values up for about 2.5 s before
                     ' processReading moves on; the UI thread is blocked meanwhile.
-                    Start = Timer
+                    Start = DateAndTime.Timer
                     Finish = Start + 2.5
-                    Do While Timer < Finish
+                    Do While DateAndTime.Timer < Finish
                     Loop
                     processReading()
 
@@ -229,9 +232,9 @@ Public Class FormUse2
                                 txtB.Text = dblBReading.ToString("##0.000")
                             End If
                         End If
-                        Start = Timer
+                        Start = DateAndTime.Timer
                         Finish = Start + 2
-                        Do While Timer < Finish
+                        Do While DateAndTime.Timer < Finish
                         Loop
                         processReading()
                         AddHandler sPort.DataReceived, AddressOf commReadingsHandler
@@ -924,7 +927,7 @@ Public Class FormUse2
     End Sub
 
     Private Sub btnBack_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnBack.Click
-        If MessageBox.Show(resMgr.GetString("Sure?"), "", _
+        If MessageBox.Show(resMgr.GetString("Sure"), "", _
                 MessageBoxButtons.YesNo, _
                 MessageBoxIcon.Hand, _
                 MessageBoxDefaultButton.Button1) = DialogResult.Yes Then
