@@ -3,10 +3,11 @@ Module CommRoutines
     Dim blnReturn As Boolean
 
     ''' <summary>
-    ''' Any open port is closed before being replaced. Error 57 makes it retry by calling itself
-    ''' with no limit, and other open errors leave the port closed. commsOpened is not set here.
+    ''' Any open port is closed before being replaced. Error 57 makes it retry by calling itself,
+    ''' up to iRetries times, and other open errors leave the port closed. commsOpened is not set
+    ''' here.
     ''' </summary>
-    Public Sub openComms()
+    Public Sub openComms(Optional ByVal iRetries As Short = 3)
         If Not sPort Is Nothing Then If sPort.IsOpen Then sPort.Close()
         sPort = New IO.Ports.SerialPort
         'the following values define the characteristics of the communcation with the sonde
@@ -26,7 +27,7 @@ Module CommRoutines
         Try
             sPort.Open()
         Catch ex As Exception
-            If Err.Number = 57 Then openComms() 'try again
+            If Err.Number = 57 And iRetries > 0 Then openComms(iRetries - 1) 'try again
         End Try
     End Sub
 

@@ -231,6 +231,7 @@ Public Class FormSet2
         dudUnits.SelectedIndex = 0
         dudUnits.Text = "Metric"
         chUnits = "M"
+        dudInt.SelectedIndex = -1 ' Mono keeps the old index through Items.Clear, and the next SelectedIndex then throws.
         dudInt.Items.Clear()
         dudInt.Items.Add("1.0")
         dudInt.Items.Add("0.5")
@@ -306,6 +307,7 @@ Public Class FormSet2
     ''' Metric offers intervals of 1.0 or 0.5 with 0.5 as the default, and English offers only 2.0.
     ''' </summary>
     Private Sub dudUnits_SelectedItemChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles dudUnits.SelectedItemChanged
+        dudInt.SelectedIndex = -1 ' Mono keeps the old index through Items.Clear, and the next SelectedIndex then throws.
         dudInt.Items.Clear()
         If dudUnits.Text = "Metric" Then
             chUnits = "M"

@@ -446,6 +446,7 @@ Public Class FormUse2
         decCurrentDepth = decStart
         iCurrentReading = 1
         dudBack.Text = 0
+        dudBack.SelectedIndex = -1 ' Mono keeps the old index through Items.Clear, and the next SelectedIndex then throws.
         dudBack.Items.Clear()
         dudBack.Enabled = False
         btnBack.Enabled = False
