@@ -125,8 +125,10 @@ Public Class DataTests
 
     <Fact>
     Public Sub DownloadWritesOneFilePerRunAndMarksTheReadings()
-        Dim rpp As String = Path.Combine("/Storage Card", "RPP Files")
         Dim run1 As New Date(2026, 2, 3, 10, 11, 0)
+        Dim run2 As Date = run1.AddDays(1)
+        ' The files, by the path the program gives them.
+        Dim rpp = Function(hole As String, run As Date) "\" & getStorageDeviceName() & "\RPP Files\" & strSiteCode & hole & "1" & run.ToString("yyyyMMddhhmm") & ".rpp"
         For Each t As String In {"V", "H", "I"}
             SaveHole(t & "1", "20", "19", "1.0", "N" & t, "M"c, t, "N"c)
             For i As Short = 1 To 2
@@ -138,26 +140,23 @@ Public Class DataTests
         Next
         Try
             downloadReadings("ALL")
-            Dim v As String() = File.ReadAllLines(Path.Combine(rpp, strSiteCode & "V11" & run1.ToString("yyyyMMddhhmm") & ".rpp"))
+            Dim v As String() = File.ReadAllLines(rpp("V1", run1))
             Assert.Equal("HOLE # = V1", v(3))
             Assert.Equal("PROBE SER # = 77", v(7))
             Assert.Equal("START DEPTH = 20", v(9))
             Assert.Equal("INCREMENT = 1", v(11))
             Assert.Equal({"+19.0   A0    200   B0     30", "      A180    -90 B180    -25", "+20.0   A0    100   B0     30"}, v.Skip(19).Take(3))
-            Dim h As String() = File.ReadAllLines(Path.Combine(rpp, strSiteCode & "H11" & run1.ToString("yyyyMMddhhmm") & ".rpp"))
-            Assert.Equal({"+19.0   A0    200   B0      0", "      A180    -90 B180      0"}, h.Skip(19).Take(2))
-            Dim i1 As String() = File.ReadAllLines(Path.Combine(rpp, strSiteCode & "I11" & run1.ToString("yyyyMMddhhmm") & ".rpp"))
-            Assert.Equal({"+19.0   A0    200   B0      0", "      A180   -200 B180      0"}, i1.Skip(19).Take(2))
+            Assert.Equal({"+19.0   A0    200   B0      0", "      A180    -90 B180      0"}, File.ReadAllLines(rpp("H1", run1)).Skip(19).Take(2))
+            Assert.Equal({"+19.0   A0    200   B0      0", "      A180   -200 B180      0"}, File.ReadAllLines(rpp("I1", run1)).Skip(19).Take(2))
             Assert.Equal(0L, Query("select count(*) from Reading where Downloaded = 'N'"))
 
-            Dim run2 As Date = run1.AddDays(1)
+            File.Delete(rpp("V1", run1))
             saveReading(NewReading("V1", 1, 7, 7, run2), 0)
-            Dim before As Integer = Directory.GetFiles(rpp, strSiteCode & "*").Length
             downloadReadings("NEW")
-            Assert.Equal(before + 1, Directory.GetFiles(rpp, strSiteCode & "*").Length)
-            Assert.True(File.Exists(Path.Combine(rpp, strSiteCode & "V11" & run2.ToString("yyyyMMddhhmm") & ".rpp")))
+            Assert.False(File.Exists(rpp("V1", run1)))
+            Assert.True(File.Exists(rpp("V1", run2)))
         Finally
-            For Each f As String In Directory.GetFiles(rpp, strSiteCode & "*")
+            For Each f As String In {rpp("V1", run1), rpp("H1", run1), rpp("I1", run1), rpp("V1", run2)}
                 File.Delete(f)
             Next
         End Try

@@ -61,3 +61,54 @@ Friend Module Harness
         Loop
     End Sub
 End Module
+
+''' <summary>
+''' A socat pseudo-terminal pair in the working directory: COM8 for the program, FAR for the
+''' probe's end, which the test plays.
+''' </summary>
+Friend Class ProbeLink
+    Implements IDisposable
+    Private ReadOnly socat As Process
+    Friend ReadOnly Far As FileStream
+
+    Friend Sub New()
+        ' A killed socat leaves its links behind.
+        File.Delete(Path.Combine(WorkDir, "COM8"))
+        File.Delete(Path.Combine(WorkDir, "FAR"))
+        Dim info As New ProcessStartInfo("socat", "pty,raw,echo=0,link=COM8 pty,raw,echo=0,link=FAR") With {.UseShellExecute = False, .WorkingDirectory = WorkDir}
+        socat = Process.Start(info)
+        Do Until File.Exists(Path.Combine(WorkDir, "COM8")) AndAlso File.Exists(Path.Combine(WorkDir, "FAR"))
+            Threading.Thread.Sleep(10)
+        Loop
+        Far = New FileStream(Path.Combine(WorkDir, "FAR"), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+    End Sub
+
+    ' What the program sent, up to its carriage return.
+    Friend Function Command() As String
+        Dim s As String = ""
+        Dim b As Integer = Far.ReadByte()
+        Do Until b = 13
+            s &= Chr(b)
+            b = Far.ReadByte()
+        Loop
+        Return s
+    End Function
+
+    ' The probe answers; the port raises DataReceived once the bytes are in, as .NET does.
+    Friend Sub Answer(ByVal frame As Byte())
+        Far.Write(frame, 0, frame.Length)
+        Far.Flush()
+        Do Until CommRoutines.sPort.BytesToRead >= frame.Length
+            Threading.Thread.Sleep(10)
+        Loop
+        Dim args As Object = Activator.CreateInstance(GetType(IO.Ports.SerialDataReceivedEventArgs), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {IO.Ports.SerialData.Chars}, Nothing)
+        GetType(IO.Ports.SerialPort).GetMethod("OnDataReceived", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {GetType(IO.Ports.SerialDataReceivedEventArgs)}, Nothing).Invoke(CommRoutines.sPort, {args})
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        CommRoutines.closeComms()
+        Far.Dispose()
+        socat.Kill()
+        socat.WaitForExit()
+    End Sub
+End Class
