@@ -150,7 +150,8 @@ Public Class FormShow
                 .GridMajor.Visible = True
             End With
         Else
-            Me.Close()
+            ' Closed once Load is over: Mono cannot finish showing a form closed during its Load.
+            BeginInvoke(New MethodInvoker(AddressOf Close))
         End If
 
     End Sub
