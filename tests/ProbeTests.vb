@@ -113,6 +113,13 @@ Public Class ProbeTests
             Read(frm, link, 36002, 31926)
             Assert.Equal({"12.34", "-3.21", "1", "2"}, {frm.txtA.Text, frm.txtB.Text, frm.txtDepth.Text, frm.txtReading.Text})
             Assert.Equal(1234, CInt(Query("select A0Reading from ReadingBackup where ReadingNo = 1")))
+            ' Back to depth 2 repeats it.
+            frm.dudBack.SelectedIndex = 0
+            frm.btnBack.PerformClick()
+            Assert.StartsWith("Are you sure?", Messages(0))
+            Assert.Equal(resMgr.GetString("Makesure"), Messages(1))
+            Assert.Equal({"2", "1"}, {frm.txtDepth.Text, frm.txtReading.Text})
+            Read(frm, link, 36002, 31926)
             Read(frm, link, 33291, 33606)
             Assert.Equal(resMgr.GetString("A0done1"), Messages.Last())
             Assert.True(frm.radA180.Checked)

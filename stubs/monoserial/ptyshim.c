@@ -42,9 +42,13 @@ int ioctl(int fd, unsigned long req, ...)
     return r;
 }
 
-static int opened(int fd)
+/* Opens through the real symbol, then empties a pty's pending input. */
+static int open_as(const char *sym, const char *path, int flags, va_list ap)
 {
+    int (*real)(const char *, int, ...) = (int (*)(const char *, int, ...))dlsym(RTLD_NEXT, sym);
+    int fd = real(path, flags, flags & (O_CREAT | O_TMPFILE) ? va_arg(ap, int) : 0);
     char *name = fd >= 0 && isatty(fd) ? ttyname(fd) : NULL;
+
     if (name && strncmp(name, "/dev/pts/", 9) == 0)
         tcflush(fd, TCIFLUSH);
     return fd;
@@ -52,32 +56,22 @@ static int opened(int fd)
 
 int open(const char *path, int flags, ...)
 {
-    static int (*real)(const char *, int, ...);
     va_list ap;
-    int mode = 0;
+    int fd;
 
-    if (flags & (O_CREAT | O_TMPFILE)) {
-        va_start(ap, flags);
-        mode = va_arg(ap, int);
-        va_end(ap);
-    }
-    if (!real)
-        real = (int (*)(const char *, int, ...))dlsym(RTLD_NEXT, "open");
-    return opened(real(path, flags, mode));
+    va_start(ap, flags);
+    fd = open_as("open", path, flags, ap);
+    va_end(ap);
+    return fd;
 }
 
 int open64(const char *path, int flags, ...)
 {
-    static int (*real)(const char *, int, ...);
     va_list ap;
-    int mode = 0;
+    int fd;
 
-    if (flags & (O_CREAT | O_TMPFILE)) {
-        va_start(ap, flags);
-        mode = va_arg(ap, int);
-        va_end(ap);
-    }
-    if (!real)
-        real = (int (*)(const char *, int, ...))dlsym(RTLD_NEXT, "open64");
-    return opened(real(path, flags, mode));
+    va_start(ap, flags);
+    fd = open_as("open64", path, flags, ap);
+    va_end(ap);
+    return fd;
 }
