@@ -143,4 +143,23 @@ Public Class ProbeTests
         Assert.Equal(0L, Query("select count(*) from ReadingBackup"))
         Assert.Equal("Y", Query("select ReadOK from Borehole"))
     End Sub
+
+    <Fact>
+    Public Sub InclinedHoleReadsOnePassAgainstTheDummyCrossAxis()
+        cUnits = "M"c
+        AP0 = -125 : AP1 = 50 : AP2 = 0 : AC0 = 0 : AC1 = 0.1
+        SaveHole("I1", "1", "1", "1.0", "N", "M"c, "I", "N"c)
+        Using link As New ProbeLink
+            openComms()
+            Dim frm As New FormUse2
+            frm.Show()
+            frm.cmbBorehole.SelectedIndex = 1
+            ' 36002 counts are 2.7468 V, less AC1 x 2.5 V of zero tilt: -125 + 50 x 2.4968 = -0.16.
+            Read(frm, link, 36002, 0)
+            Assert.Equal("-0.16", frm.txtA.Text)
+            Assert.Equal({resMgr.GetString("Bholedone")}, Messages)
+        End Using
+        AC1 = 0
+        Assert.Equal(-16, CInt(Query("select A0Reading from Reading where BoreholeNo = 'I1'")))
+    End Sub
 End Class
