@@ -95,7 +95,7 @@ Public Class FormShow
         ' Depth increases down the chart.
         Chart1.ChartArea.AxisY.Reversed = True
         buildData("A")
-        ' Face B is read only when face A found readings. Otherwise the form closes during Load.
+        ' Face B is read only when face A found readings. Otherwise the form closes once Load is over.
         If blnDataGood = True Then
             buildData("B")
             ' The clamps below leave Min at -2 or lower and Max at 0 or higher, so the zero
