@@ -11,12 +11,14 @@ Public Class FormDump
         buildSiteList(cmbSite)
 
         ind = -1
+        ' Each selection below runs cmbSite_SelectedIndexChanged, which moves strSiteCode.
+        Dim strCurrent As String = strSiteCode
 
         For i = 0 To cmbSite.Items.Count - 1
 
             cmbSite.SelectedIndex = i       ' index selected
 
-            If cmbSite.SelectedValue = strSiteCode Then
+            If cmbSite.SelectedValue = strCurrent Then
                 ind = i
                 Exit For
             End If

@@ -378,6 +378,8 @@ Module MiscRoutines
         Dim cmdTxt As String
         Dim i As Short
         Dim mySelectedItem As ComboEntry
+        ' Filling the combo runs the form's SelectedIndexChanged, which moves strSiteCode.
+        Dim strCurrent As String = strSiteCode
         buildSiteList = True
         cmdTxt = "select SiteCode, SiteName,Boreholes from Site  order by SiteName"
         dr = readData(cmdTxt)
@@ -385,10 +387,10 @@ Module MiscRoutines
             buildSiteList = False
         End If
         dr.Close()
-        If Not (strSiteCode Is Nothing OrElse strSiteCode = "") Then
+        If Not (strCurrent Is Nothing OrElse strCurrent = "") Then
             For i = 0 To cmbBox.Items.Count - 1
                 mySelectedItem = cmbBox.Items(i)
-                If mySelectedItem.elCode = strSiteCode Then cmbBox.SelectedIndex = i
+                If mySelectedItem.elCode = strCurrent Then cmbBox.SelectedIndex = i
             Next
         End If 'finished selecting correct site
 
