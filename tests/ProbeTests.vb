@@ -92,6 +92,14 @@ Public Class ProbeTests
         Return {Asc("R"), CByte(a0 \ 256), CByte(a0 Mod 256), CByte(a180 \ 256), CByte(a180 Mod 256), CByte(b0 \ 256), CByte(b0 Mod 256), CByte(b180 \ 256), CByte(b180 Mod 256), 0, 0, 0, 0, 56}
     End Function
 
+    ' The survey screen on the first hole, with the port open.
+    Private Function Survey() As FormUse2
+        openComms()
+        Survey = New FormUse2
+        Survey.Show()
+        Survey.cmbBorehole.SelectedIndex = 1
+    End Function
+
     Private Sub Read(ByVal frm As FormUse2, ByVal link As ProbeLink, ByVal a As Integer, ByVal b As Integer, Optional ByVal a180 As Integer = -1)
         frm.btnRead.PerformClick()
         Assert.Equal("D", link.Command())
@@ -105,10 +113,7 @@ Public Class ProbeTests
         AP0 = -125 : AP1 = 50 : AP2 = 0 : BP0 = -125 : BP1 = 50
         SaveHole("B1", "2", "1", "1.0", "N", "M"c, "V", "N"c)
         Using link As New ProbeLink
-            openComms()
-            Dim frm As New FormUse2
-            frm.Show()
-            frm.cmbBorehole.SelectedIndex = 1
+            Dim frm As FormUse2 = Survey()
             ' A0 pass: counts 36002 and 31926 show as 12.34 and -3.21 at depth 2.
             Read(frm, link, 36002, 31926)
             Assert.Equal({"12.34", "-3.21", "1", "2"}, {frm.txtA.Text, frm.txtB.Text, frm.txtDepth.Text, frm.txtReading.Text})
@@ -145,15 +150,28 @@ Public Class ProbeTests
     End Sub
 
     <Fact>
+    Public Sub TheFrameAfterTheStabilisationWaitIsDroppedAndReadComesBackOn()
+        cUnits = "M"c
+        AP0 = -125 : AP1 = 50 : AP2 = 0 : BP0 = -125 : BP1 = 50
+        SaveHole("B1", "2", "1", "1.0", "N", "M"c, "V", "N"c)
+        Using link As New ProbeLink
+            Dim frm As FormUse2 = Survey()
+            GetType(FormUse2).GetField("blnStabilising", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(frm, True)
+            Read(frm, link, 36002, 31926)
+            Assert.Equal({"", "2"}, {frm.txtA.Text, frm.txtDepth.Text})
+            Assert.True(frm.btnRead.Enabled)
+            Read(frm, link, 36002, 31926)
+            Assert.Equal({"12.34", "1"}, {frm.txtA.Text, frm.txtDepth.Text})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub InclinedHoleReadsOnePassAgainstTheDummyCrossAxis()
         cUnits = "M"c
         AP0 = -125 : AP1 = 50 : AP2 = 0 : AC0 = 0 : AC1 = 0.1
         SaveHole("I1", "1", "1", "1.0", "N", "M"c, "I", "N"c)
         Using link As New ProbeLink
-            openComms()
-            Dim frm As New FormUse2
-            frm.Show()
-            frm.cmbBorehole.SelectedIndex = 1
+            Dim frm As FormUse2 = Survey()
             ' 36002 counts are 2.7468 V, less AC1 x 2.5 V of zero tilt: -125 + 50 x 2.4968 = -0.16.
             Read(frm, link, 36002, 0)
             Assert.Equal("-0.16", frm.txtA.Text)

@@ -117,9 +117,10 @@ Public Class FormUse2
             Exit Sub
         End If
         ' After a stabilisation wait, the first frame that arrives is dropped with no display and
-        ' no save.
+        ' no save; Read comes on again for the next one.
         If blnStabilising Then
             blnStabilising = False
+            btnRead.Enabled = True
 
         Else
             MenuItem5.Enabled = True
