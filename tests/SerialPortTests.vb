@@ -110,6 +110,12 @@ Public Class SerialPortTests
         Assert.True(WaitUntil(Function() port.InBufferCount = 3))
         Assert.Equal(New Byte() {0, &H80, &HFF}, port.InputArray())
         Assert.Null(port.InputArray())
+
+        ' Bytes still buffered when the port closes can be taken after.
+        SendFromFar(New Byte() {7})
+        Assert.True(WaitUntil(Function() port.InBufferCount = 1))
+        port.PortOpen = False
+        Assert.Equal(New Byte() {7}, port.InputArray())
     End Sub
 
     <Fact>

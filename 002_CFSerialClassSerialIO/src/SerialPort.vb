@@ -74,6 +74,7 @@ Public Class SerialPort
     Private Const FERRORCHAR As Int32 = &H400 ' Enable replacement of error char 
     Private Const FNULL As Int32 = &H800 '  Enable null striping       
     Private Const FRTSCONTROL As Int32 = &H3000 '  RTS Flow control bit 
+    Private Const FRTSHANDSHAKE As Int32 = &H2000 '  RTS Flow control field set to handshake
     Private Const FABORTONOERROR As Int32 = &H4000 '  Abort all reads on error   
 
     Private Const GENERIC_READ As Int32 = &H80000000
@@ -127,6 +128,11 @@ Public Class SerialPort
     Private m_RxBuffer As Byte()
     Private m_EnableOnComm As Boolean
     Private ReadThread As Thread
+    ''' <summary>
+    ''' Guards m_RxBuffer between the read thread and InputArray and InputString; unlike ReadThread
+    ''' it is never cleared, so it still serves once the port is closed.
+    ''' </summary>
+    Private m_RxLock As New Object
     Private m_RTSEnable As Boolean
     Private m_DTREnable As Boolean
     Private m_EnableHardwareFlowcontrol As Boolean
@@ -262,11 +268,11 @@ Public Class SerialPort
             If m_Handle <> INVALID_HANDLE_VALUE Then
                 bWasOpen = True
             End If
-            m_Port = Value
             '   If invalid COM port number
-            If m_Port < 1 Then
+            If Value < 1 Then
                 Throw New Exception("Invalid port number")
             End If
+            m_Port = Value
             '   Close serial port if already open
             If bWasOpen Then
                 ' Changing the port while open closes it; it is not reopened on the new port.
@@ -442,13 +448,13 @@ Public Class SerialPort
         Dim iArray() As Byte
 
         If Not m_RxBuffer Is Nothing Then
+            Monitor.Enter(m_RxLock)
             ReDim iBuffer(m_RxBuffer.Length - 1)
-            Monitor.Enter(ReadThread)
             '   Move from rxBuffer to iBuffer
             m_RxBuffer.CopyTo(iBuffer, 0)
             '   Kill rxBuffer
             m_RxBuffer = Nothing
-            Monitor.Exit(ReadThread)
+            Monitor.Exit(m_RxLock)
             iArray = iBuffer
         End If
 
@@ -464,13 +470,13 @@ Public Class SerialPort
         Dim objStr As New ASCIIEncoding
 
         If Not m_RxBuffer Is Nothing AndAlso m_RxBuffer.Length > 0 Then
-            Monitor.Enter(ReadThread)
+            Monitor.Enter(m_RxLock)
             ReDim iBuffer(m_RxBuffer.Length - 1)
             '   Move from rxBuffer to iBuffer
             m_RxBuffer.CopyTo(iBuffer, 0)
             '   Kill rxBuffer
             m_RxBuffer = Nothing
-            Monitor.Exit(ReadThread)
+            Monitor.Exit(m_RxLock)
             Return objStr.GetString(iBuffer, 0, iBuffer.Length)
         End If
     End Function
@@ -571,7 +577,7 @@ Public Class SerialPort
         If m_Port > 0 Then
 
             If m_Handle > 0 Then
-                Close()
+                m_Handle = Close()
             End If
 
             ' Port 3 opens the device "COM3:". Share mode 0 requests exclusive access.
@@ -626,9 +632,9 @@ Public Class SerialPort
             iNumBytesRead = ReadFile(m_Handle, bBuffer, m_RXBufferSize, iCurrentBytesRead, Nothing)
 
             If iCurrentBytesRead > 0 Then
-                ' InputArray and InputString lock on this same thread object, so a chunk is never
-                ' appended while they copy and clear the buffer.
-                Monitor.Enter(ReadThread)
+                ' InputArray and InputString take this same lock, so a chunk is never appended
+                ' while they copy and clear the buffer.
+                Monitor.Enter(m_RxLock)
 
                 Dim oldiRxBuff As Int32 = 0
 
@@ -666,7 +672,7 @@ Public Class SerialPort
                     ReDim Preserve m_RxBuffer(oldiRxBuff + iCurrentBytesRead - 1)
                     bBuffer.CopyTo(m_RxBuffer, oldiRxBuff)
                 End If
-                Monitor.Exit(ReadThread)
+                Monitor.Exit(m_RxLock)
 
                 '   Generate comm event if enabled
                 If m_EnableOnComm Then
@@ -734,11 +740,11 @@ Public Class SerialPort
         If Not m_EnableHardwareFlowcontrol Then
             DCB.Bits = DCB.Bits And (&HFFFF - FOUTXCTSFLOW)
             ' FRTSCONTROL covers two bits (&H3000), so the whole field is written to 0 here or to
-            ' both bits set below.
+            ' handshake (&H2000) below; both bits set would be toggle mode.
             DCB.Bits = DCB.Bits And (&HFFFF - FRTSCONTROL)
         Else
             DCB.Bits = DCB.Bits Or FOUTXCTSFLOW
-            DCB.Bits = DCB.Bits Or FRTSCONTROL
+            DCB.Bits = (DCB.Bits And (&HFFFF - FRTSCONTROL)) Or FRTSHANDSHAKE
         End If
 
     End Sub
