@@ -24,9 +24,24 @@ Public Class ChartTests
         Return CType(frm.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm), ChartDataSeries)
     End Function
 
-    Private Shared Function Points(ByVal s As ChartDataSeries) As Double()
-        Return Enumerable.Range(0, 3).SelectMany(Function(i) {Math.Round(s.X(i), 4), s.Y(i)}).ToArray()
+    ' The series' points as X, Y pairs; it must hold just these.
+    Private Shared Function Points(ByVal s As ChartDataSeries, Optional ByVal n As Integer = 3) As Double()
+        Assert.Equal(n, s.PointData.Length)
+        Return Enumerable.Range(0, n).SelectMany(Function(i) {Math.Round(s.X(i), 4), s.Y(i)}).ToArray()
     End Function
+
+    Private Shared Sub Run(ByVal day As Integer, ByVal readings As Short, ByVal a0 As Func(Of Short, Short))
+        Dim r As Reading
+        r.Borehole = "B1"
+        dtReadingsDate = New Date(2026, 1, day, 9, 0, 0)
+        r.RDate = dateToString(dtReadingsDate)
+        r.A180Reading = -100
+        For n As Short = 1 To readings
+            r.SeqNo = n
+            r.A0Reading = a0(n)
+            saveReading(r, 180)
+        Next
+    End Sub
 
     <Fact>
     Public Sub ProfileShowsTheChangeBetweenTheTwoLatestRuns()
@@ -56,6 +71,23 @@ Public Class ChartTests
         frm.mnuB.PerformClick()
         Assert.Equal({0.15, 1, 0.1, 2, 0.05, 3}, Points(Series(frmShow1, "series1")))
         Assert.Empty(Messages)
+    End Sub
+
+    <Fact>
+    Public Sub APartialLatestRunIsPairedWithTheRowsOfTheRunBefore()
+        ' The previous run is 1.5 at readings 1-3; the latest, cut short, 2.0 and 2.5 at 1-2.
+        Run(5, 3, Function(n) 200)
+        Run(12, 2, Function(n) 200 + 100 * n)
+        strHoleToShow = "B1"
+        Dim frm As New FormShow
+        frm.Show()
+        Assert.Equal({1.0, 2, 0.5, 3}, Points(Series(frm, "series1"), 2))
+        frm.mnuA.PerformClick()
+        Assert.Equal({1.0, 2, 0.5, 3}, Points(Series(frmShow1, "series1"), 2))
+        ' With the readings gone since, the single face says so.
+        commExec("delete from Reading")
+        frm.mnuB.PerformClick()
+        Assert.Equal({"There are no readings for this borehole."}, Messages)
     End Sub
 
     <Fact>

@@ -205,10 +205,11 @@ Public Class FormShow
                     If intRDNo > 2 Then
                         Exit Do
                     End If
-                    ' Cuts both arrays to the length of the latest set. Previous rows are paired
-                    ' with current ones by row position, not by ReadingNo.
+                    ' Cuts arThis to the length of the latest set and empties arPrev, with room for
+                    ' a previous set that may be longer. Previous rows are paired with current ones
+                    ' by row position, not by ReadingNo.
                     ReDim Preserve arThis(intCount - 1)
-                    ReDim Preserve arPrev(intCount - 1)
+                    ReDim arPrev(500)
                     intCount = 0
                     ' From here, rDate holds the previous reading's date, so later rows on that
                     ' date go to arPrev.
@@ -224,19 +225,24 @@ Public Class FormShow
             Loop
             rdrData.Close()
             If strFace = "A" Then
-                intL = intCount - 1
+                ' Only the rows that both sets have are plotted, so each series is cut to them.
+                intL = Math.Min(intCount, arThis.Length) - 1
                 For intCount = 0 To intL
                     ' Plots the change since the previous reading. The previous series sits at X =
                     ' 0 as the baseline. For example, 2.1 now against 1.6 before plots at 0.5.
                     series1.X(intCount) = (arThis(intCount) - arPrev(intCount))
                     series2.X(intCount) = 0
                 Next intCount
+                series1.PointData.Length = intL + 1
+                series2.PointData.Length = intL + 1
             Else
-                intL = intCount - 1
+                intL = Math.Min(intCount, arThis.Length) - 1
                 For intCount = 0 To intL
                     series3.X(intCount) = arThis(intCount) - arPrev(intCount)
                     series4.X(intCount) = 0
                 Next intCount
+                series3.PointData.Length = intL + 1
+                series4.PointData.Length = intL + 1
             End If
         End If
    End Sub

@@ -135,6 +135,7 @@ Public Class FormShowOne
 
 
         Dim reader As SqlCeDataReader = getData()
+        If reader Is Nothing Then Exit Sub
         I = 0
 
         While reader.Read
@@ -169,8 +170,10 @@ Public Class FormShowOne
                 If j > 2 Then
                     Exit While
                 Else
+                    ' arThis keeps the current set's length; arPrev is emptied, with room for a
+                    ' previous set that may be longer.
                     ReDim Preserve arThis(I - 1)
-                    ReDim Preserve arPrev(I - 1)
+                    ReDim arPrev(500)
                     I = 0                                               ' reset array ptr
                     ' The row that ended the current set is the first row of the previous set. It
                     ' is stored here because the loop will not return to it.
@@ -182,7 +185,8 @@ Public Class FormShowOne
             End If
         End While
         reader.Close()
-        totGroups = I - 1
+        ' Only the rows that both sets have are plotted, so both series are cut to them.
+        totGroups = Math.Min(I, arThis.Length) - 1
         For theJ = 0 To totGroups
             ' The plotted value is the change in displacement from the previous set at the same
             ' position. The previous set is drawn as a zero line so that it serves as the
@@ -190,6 +194,8 @@ Public Class FormShowOne
             series1.X(theJ) = arThis(theJ) - arPrev(theJ)                ' xaxis is diff between readings
             series2.X(theJ) = 0
         Next
+        series1.PointData.Length = totGroups + 1
+        series2.PointData.Length = totGroups + 1
     End Sub
     Private Function setDepth(ByVal theRNo As Short) As Decimal
         Dim totGroups As Decimal
@@ -215,8 +221,13 @@ Public Class FormShowOne
          Replace(strSiteCode, "'", "''") & "' and boreholeno='" & Replace(Me.strHole, "'", "''") & "'"
         results = readData(Me.strComm)
         results.Read()
-        ' This expects at least one reading for the hole. With none, max() returns NULL and this
-        ' read fails.
+        ' With no reading for the hole, max() returns NULL: there is nothing to show.
+        If results.IsDBNull(0) Then
+            results.Close()
+            myBeep()
+            MessageBox.Show("There are no readings for this borehole.")
+            Return Nothing
+        End If
         Me.rDate = results.GetDateTime(0)
         results.Close()
 
