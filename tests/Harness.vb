@@ -70,6 +70,9 @@ Friend Class ProbeLink
     Implements IDisposable
     Private ReadOnly socat As Process
     Friend ReadOnly Far As FileStream
+    ' The answers go through a stream of their own: a short write on Far would send what Far has
+    ' read along with it.
+    Private ReadOnly FarOut As FileStream
 
     Friend Sub New()
         ' A killed socat leaves its links behind.
@@ -81,6 +84,7 @@ Friend Class ProbeLink
             Threading.Thread.Sleep(10)
         Loop
         Far = New FileStream(Path.Combine(WorkDir, "FAR"), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+        FarOut = New FileStream(Path.Combine(WorkDir, "FAR"), FileMode.Open, FileAccess.Write, FileShare.ReadWrite, 1)
     End Sub
 
     ' What the program sent, up to its carriage return.
@@ -96,9 +100,10 @@ Friend Class ProbeLink
 
     ' The probe answers; the port raises DataReceived once the bytes are in, as .NET does.
     Friend Sub Answer(ByVal frame As Byte())
-        Far.Write(frame, 0, frame.Length)
-        Far.Flush()
-        Do Until CommRoutines.sPort.BytesToRead >= frame.Length
+        Dim waiting As Integer = CommRoutines.sPort.BytesToRead
+        FarOut.Write(frame, 0, frame.Length)
+        FarOut.Flush()
+        Do Until CommRoutines.sPort.BytesToRead >= waiting + frame.Length
             Threading.Thread.Sleep(10)
         Loop
         Dim args As Object = Activator.CreateInstance(GetType(IO.Ports.SerialDataReceivedEventArgs), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {IO.Ports.SerialData.Chars}, Nothing)
@@ -108,6 +113,7 @@ Friend Class ProbeLink
     Public Sub Dispose() Implements IDisposable.Dispose
         CommRoutines.closeComms()
         Far.Dispose()
+        FarOut.Dispose()
         socat.Kill()
         socat.WaitForExit()
     End Sub

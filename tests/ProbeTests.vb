@@ -65,6 +65,12 @@ Public Class ProbeTests
         frm.Show()
         Assert.Equal({resMgr.GetString("Noprobe")}, Messages)
         Assert.False(frm.btnBegin.Enabled)
+        ' With no site set up either, the screen still opens.
+        commExec("delete from Site")
+        frm = New FormUse1
+        frm.Show()
+        Assert.True(frm.Visible)
+        Assert.Equal(2, Messages.Count)
     End Sub
 
     <Fact>
@@ -114,8 +120,14 @@ Public Class ProbeTests
         SaveHole("B1", "2", "1", "1.0", "N", "M"c, "V", "N"c)
         Using link As New ProbeLink
             Dim frm As FormUse2 = Survey()
-            ' A0 pass: counts 36002 and 31926 show as 12.34 and -3.21 at depth 2.
-            Read(frm, link, 36002, 31926)
+            ' A0 pass: counts 36002 and 31926 show as 12.34 and -3.21 at depth 2, the frame coming
+            ' in two pieces.
+            frm.btnRead.PerformClick()
+            Assert.Equal("D", link.Command())
+            Dim frame As Byte() = ReadingFrame(36002, 36002, 31926, 31926)
+            link.Answer(frame.Take(5).ToArray())
+            Assert.Equal({"", "2"}, {frm.txtA.Text, frm.txtDepth.Text})
+            link.Answer(frame.Skip(5).ToArray())
             Assert.Equal({"12.34", "-3.21", "1", "2"}, {frm.txtA.Text, frm.txtB.Text, frm.txtDepth.Text, frm.txtReading.Text})
             Assert.Equal(1234, CInt(Query("select A0Reading from ReadingBackup where ReadingNo = 1")))
             ' Back to depth 2 repeats it.

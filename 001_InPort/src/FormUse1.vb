@@ -22,9 +22,8 @@ Public Class FormUse1
         ' Stays disabled until guiUpdate runs.
         btnBegin.Enabled = False
         buildSiteList(cmbSite)
-        ' Needs buildSiteList to leave a site selected; with an empty list SelectedValue is
-        ' Nothing.
-        strSiteCode = cmbSite.SelectedValue.ToString
+        ' With no site in the list SelectedValue is Nothing, and strSiteCode is left as it was.
+        If cmbSite.SelectedValue IsNot Nothing Then strSiteCode = cmbSite.SelectedValue.ToString
         dtReadingsDate = Now
         strReadingsDate = dateToString(dtReadingsDate)
 

@@ -90,6 +90,10 @@ Public Class FormUse2
 
     Private Sub commReadingsHandler(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs)
 
+        ' A reading frame is 14 bytes; one that has only partly come waits, still attached, for
+        ' the rest.
+        If sPort.BytesToRead > 0 And sPort.BytesToRead < 14 Then Exit Sub
+
 
         ' Detached on entry so further data cannot raise another call while this one is handled;
         ' later steps attach it again once the reading is dealt with.
