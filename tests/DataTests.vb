@@ -121,6 +121,10 @@ Public Class DataTests
         deleteReadings("ALL")
         Assert.Equal(0L, Query("select count(*) from Reading"))
         Assert.Equal({resMgr.GetString("Deldone1") & "1" & resMgr.GetString("Deldone2"), resMgr.GetString("Deldone1") & "1" & resMgr.GetString("Deldone2")}, Messages)
+        ' A count past a Short's range is shown as well.
+        commExec("with recursive n(i) as (select 1 union all select i + 1 from n where i < 40000) insert into Reading (SiteCode, ReadingNo, Downloaded) select '" & strSiteCode & "', i, 'Y' from n")
+        deleteReadings("DL")
+        Assert.Equal(resMgr.GetString("Deldone1") & "40000" & resMgr.GetString("Deldone2"), Messages.Last())
     End Sub
 
     <Fact>

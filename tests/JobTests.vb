@@ -123,6 +123,7 @@ Public Class JobTests
         Using link As New ProbeLink
             f.mnuRegFob.PerformClick()
             Assert.Equal("S", link.Command())
+            Assert.True(commSend("S"))
             link.Answer(Text.Encoding.ASCII.GetBytes("FOB1" & vbCr))
             Assert.Equal({True, False, False}, {f.txtFobMess.Visible, f.txtFobMess2.Visible, f.btnOK.Visible})
             link.Answer(Text.Encoding.ASCII.GetBytes("FOB2" & vbCr))
@@ -130,6 +131,7 @@ Public Class JobTests
             f.btnOK.PerformClick()
             Assert.False(CommRoutines.sPort.IsOpen)
             Assert.False(f.txtFobMess.Visible)
+            Assert.False(commSend("S"))
         End Using
     End Sub
 
@@ -159,17 +161,33 @@ Public Class JobTests
         f.cmbBorehole.SelectedIndex = 1
         Assert.Equal({"B1(N)", "N"}, {f.cmbBorehole.Text, f.txtA0Dir.Text})
         f.txtEnd.Text = "2"
+        f.dudInt.Text = "1.0"
         f.btnSave.PerformClick()
         Assert.Equal(2, CInt(Query("select EndDepth from Borehole where BoreholeNo = 'B1'")))
-        ' Delete B2, then the last hole.
+        ' A metric hole picked after an English one keeps its interval.
+        f.cmbBorehole.SelectedIndex = 2
+        f.cmbBorehole.SelectedIndex = 1
+        Assert.Equal(1D, CDec(f.dudInt.Text))
+        ' Delete B2; with a hole to add again, Save of an amended hole goes back to new holes and
+        ' Amend loads the hole the list still shows.
         f.cmbBorehole.SelectedIndex = 2
         f.btnDelete.PerformClick()
         f.btnAmend.PerformClick()
         f.cmbBorehole.SelectedIndex = 1
+        f.btnSave.PerformClick()
+        f.btnAmend.PerformClick()
+        f.txtEnd.Text = "3"
+        f.btnSave.PerformClick()
+        Assert.Equal(3, CInt(Query("select EndDepth from Borehole where BoreholeNo = 'B1'")))
+        ' Then the last hole: two can be added again.
+        f.btnAmend.PerformClick()
         f.btnDelete.PerformClick()
         Assert.Equal(0L, Query("select count(*) from Borehole"))
         Assert.Equal(2, Messages.Where(Function(m) m = Msg("Deleted")).Count())
         Assert.True(f.txtBorehole.Visible)
+        hole("B3", "N")
+        Assert.True(f.txtBorehole.Visible)
+        Assert.Single(Messages.Where(Function(m) m = "All holes are now set up."))
     End Sub
 
     <Fact>

@@ -49,6 +49,7 @@ Module CommRoutines
     Friend Function commSend(ByVal strTheString As String) As Boolean
         Try
             sPort.WriteLine(strTheString)
+            Return True
         Catch ex As Exception
         End Try
     End Function

@@ -31,14 +31,13 @@ Module DataRoutines
         End If
         Return tmp
     End Function
-    Friend Function commExec(ByVal commString As String) As Short
-        Dim iRecords As Short
+    Friend Function commExec(ByVal commString As String) As Integer
+        Dim iRecords As Integer
         Dim iCalCount As Short
         objCmd.CommandText = commString
         Try
-            ' The returned count is from this first statement only. Counts above 32767 do not fit
-            ' the Short.
-            iRecords = CShort(objCmd.ExecuteNonQuery)
+            ' The returned count is from this first statement only.
+            iRecords = CInt(objCmd.ExecuteNonQuery)
             ' Precondition: commString has at least 11 characters, or Substring throws. After any
             ' "alter table", probe cProbe is stamped in Calibration. An existing row gets
             ' LastCalMessage set to now. Otherwise a placeholder row with operator XX, zero
@@ -196,6 +195,7 @@ Module DataRoutines
             Bhole = Nothing
             drReadings.Close()
         End While
+        drHoles.Close()
     End Function
     Friend Sub markReadings(ByVal strTheHole As String, ByVal strMode As String)
         Dim commString As String
@@ -218,7 +218,7 @@ Module DataRoutines
         commExec(commString)
     End Sub
     Friend Sub deleteReadings(ByVal strMode As String)
-        Dim just_deleted As Short
+        Dim just_deleted As Integer
         Dim commString As String
         ' "DL" removes only readings already marked downloaded. "ALL" removes every reading for
         ' the site, downloaded or not. Other values leave commString Nothing.

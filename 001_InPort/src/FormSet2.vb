@@ -85,10 +85,10 @@ Public Class FormSet2
             ElseIf dudInt.Text = "" Then
                 checkFields = False
                 strErrMess = resMgr.GetString("Flds")
-            ElseIf Regex.Match(txtStart.Text, "[0-9]+").Success = False Then
+            ElseIf Regex.Match(txtStart.Text, "^[0-9]*[.,]?[0-9]+$").Success = False Then
                 checkFields = False
                 strErrMess = resMgr.GetString("Flds")
-            ElseIf Regex.Match(txtEnd.Text, "[0-9]+").Success = False Then
+            ElseIf Regex.Match(txtEnd.Text, "^[0-9]*[.,]?[0-9]+$").Success = False Then
                 checkFields = False
                 strErrMess = resMgr.GetString("Flds")
             End If
@@ -102,10 +102,10 @@ Public Class FormSet2
             ElseIf dudInt.Text = "" Then
                 checkFields = False
                 strErrMess = resMgr.GetString("Flds")
-            ElseIf Regex.Match(txtStart.Text, "[0-9]+").Success = False Then
+            ElseIf Regex.Match(txtStart.Text, "^[0-9]*[.,]?[0-9]+$").Success = False Then
                 checkFields = False
                 strErrMess = resMgr.GetString("Flds")
-            ElseIf Regex.Match(txtEnd.Text, "[0-9]+").Success = False Then
+            ElseIf Regex.Match(txtEnd.Text, "^[0-9]*[.,]?[0-9]+$").Success = False Then
                 checkFields = False
                 strErrMess = resMgr.GetString("Flds")
             End If
@@ -184,7 +184,6 @@ Public Class FormSet2
             With objBorehole
                 txtStart.Text = .StartDepth
                 txtEnd.Text = .EndDepth
-                dudInt.Text = .Interval
                 txtA0Dir.Text = .A0Dir
                 ' Each index change fires cmbType_SelectedIndexChanged, which also updates
                 ' strProbeType. If no code matches, the combo is left on the last entry,
@@ -206,6 +205,8 @@ Public Class FormSet2
                     dudUnits.Text = "English"
                     chUnits = "E"
                 End If
+                ' Set after the units, as a change of units resets the interval list.
+                dudInt.Text = .Interval
                 ' Remembered for the profile view opened from mnuShow.
                 strborehole = .BoreholeNo
                 mnuShow.Enabled = True
@@ -245,6 +246,8 @@ Public Class FormSet2
         txtBorehole.Visible = False
         cmbBorehole.Visible = True
         btnAmend.Enabled = False
+        ' A hole the combo already shows raises no SelectedIndexChanged, so it is loaded here.
+        If cmbBorehole.SelectedIndex > 0 Then cmbBorehole_SelectedIndexChanged(sender, e)
     End Sub
     Private Sub enterAmendMode()
         Me.btnAmend.Enabled = False
@@ -252,7 +255,7 @@ Public Class FormSet2
         Me.cmbBorehole.Visible = True
         btnDelete.Visible = True
         blnAllDone = True
-        ' With the combo visible, this selection runs getHole and loads the first hole.
+        ' Index 0 is the empty entry, so no hole is loaded until one is picked.
         cmbBorehole.SelectedIndex = 0
         mnuUser.Enabled = True
     End Sub
@@ -285,6 +288,7 @@ Public Class FormSet2
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         If cmbBorehole.SelectedValue.ToString <> "" Then
             deleteHole(cmbBorehole.SelectedValue.ToString)
+            intHolesSetUp -= 1
             MessageBox.Show(resMgr.GetString("Deleted"))
             popBoreholeCombo(Me.cmbBorehole)
 

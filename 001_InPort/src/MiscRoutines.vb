@@ -183,9 +183,8 @@ Module MiscRoutines
         Dim CmdTxt As String
         'check if this is new calibration data
         Dim strCalDate As String = cCalDate.ToString(cultureUS.DateTimeFormat)
-        ' There is no ORDER BY, so when a probe has several rows the date compared is from
-        ' whichever row the reader returns first.
-        CmdTxt = "select CalDate from Calibration where ProbeNo=" & cProbe
+        ' Newest first, so when a probe has several rows the date compared is the latest.
+        CmdTxt = "select CalDate from Calibration where ProbeNo=" & cProbe & " order by CalDate desc"
         dr = readData(CmdTxt)
         If dr.Read Then 'read only a single record from database
             CalDate = dr.GetDateTime(0)
@@ -237,6 +236,8 @@ Module MiscRoutines
             cmdtext = "Update Site set SiteName = '" & sqlText(strSiteName) & "',Operator = '" & sqlText(strOperator) & "',Boreholes = " & intBoreholes & " where SiteCode = '" & sqlText(strSiteCode) & "'"
         End If
         commExec(cmdtext)
+        ' commExec throws on a failed statement, so reaching here means it is saved.
+        Return True
     End Function
     Friend Sub deleteSite()
         Dim cmdtext As String
@@ -278,7 +279,7 @@ Module MiscRoutines
     Friend Function countBoreholes(ByVal strSite As String) As Short
         Dim dr As SqlServerCe.SqlCeDataReader
         Dim CmdTxt As String
-        CmdTxt = "select count(*) from borehole where sitecode = '" & sqlText(strSiteCode) & "'"
+        CmdTxt = "select count(*) from borehole where sitecode = '" & sqlText(strSite) & "'"
         dr = readData(CmdTxt) 'placed here in main form
         ' count(*) always yields exactly one row, so the result of Read is not checked.
         dr.Read()
