@@ -513,12 +513,12 @@ Module DataRoutines
         lastHole = ""
         iHoleFileNo = 0
 
-        Dim DoubBS As Decimal
+        Dim decStations As Decimal
         Dim opDepth As Decimal
-        Dim EastSens As Short
-        Dim NorthSens As Short
-        Dim EastBias As Short
-        Dim NorthBias As Short
+        Dim iA0 As Short
+        Dim iA180 As Short
+        Dim iB0 As Short
+        Dim iB180 As Short
         Dim readingOperator As String
         Do While drReadings.Read
             ' The 1900 sentinel and the empty lastHole make the first row always open a file.
@@ -535,37 +535,36 @@ Module DataRoutines
                 ' Number of stations from EndDepth to StartDepth. With StartDepth 20, EndDepth 2
                 ' and Interval 2 this is (20 - 2) / 2 + 1 = 10. A zero Interval throws here,
                 ' outside the Try.
-                DoubBS = ((.StartDepth - .EndDepth) / .Interval) + 1
+                decStations = ((.StartDepth - .EndDepth) / .Interval) + 1
 
                 Try
-                    ' ReadingNo 1 maps to StartDepth and ReadingNo DoubBS maps to EndDepth. In the
+                    ' ReadingNo 1 maps to StartDepth and ReadingNo decStations maps to EndDepth. In the
                     ' example, ReadingNo 1 gives (10 - 1) * 2 + 2 = 20 and ReadingNo 10 gives 2.
                     ' On failure opDepth keeps the previous row's value.
-                    opDepth = ((DoubBS - drReadings.Item("ReadingNo")) * .Interval) + .EndDepth
+                    opDepth = ((decStations - drReadings.Item("ReadingNo")) * .Interval) + .EndDepth
                 Catch ex As Exception
                     MessageBox.Show("1 - " & ex.Message)
                 End Try
             End With
 
             ' These take columns by position from getReadings. Columns 5 to 8 are A0Reading,
-            ' A180Reading, B0Reading and B180Reading, so EastSens holds A0, NorthSens holds A180,
-            ' EastBias holds B0 and NorthBias holds B180. Changing that select list shifts them.
-            EastSens = drReadings.Item(5)
-            NorthSens = drReadings.Item(6)
-            EastBias = drReadings.Item(7)
-            NorthBias = drReadings.Item(8)
+            ' A180Reading, B0Reading and B180Reading; changing that select list shifts them.
+            iA0 = drReadings.Item(5)
+            iA180 = drReadings.Item(6)
+            iB0 = drReadings.Item(7)
+            iB180 = drReadings.Item(8)
             ' Type "H" writes zero for both B values. Type "I" writes A180 as the negated A0. Any
             ' other type gets a header but no data lines.
             Select Case MiscRoutines.strProbeType
                 Case "V"
-                    aFile.WriteLine(strDataLine1, opDepth, EastSens, EastBias)
-                    aFile.WriteLine(strDataLine2, NorthSens, NorthBias)
+                    aFile.WriteLine(strDataLine1, opDepth, iA0, iB0)
+                    aFile.WriteLine(strDataLine2, iA180, iB180)
                 Case "H"
-                    aFile.WriteLine(strDataLine1, opDepth, EastSens, 0)
-                    aFile.WriteLine(strDataLine2, NorthSens, 0)
+                    aFile.WriteLine(strDataLine1, opDepth, iA0, 0)
+                    aFile.WriteLine(strDataLine2, iA180, 0)
                 Case "I"
-                    aFile.WriteLine(strDataLine1, opDepth, EastSens, 0)
-                    aFile.WriteLine(strDataLine2, EastSens * -1, 0)
+                    aFile.WriteLine(strDataLine1, opDepth, iA0, 0)
+                    aFile.WriteLine(strDataLine2, iA0 * -1, 0)
             End Select
 
 

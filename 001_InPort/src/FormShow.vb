@@ -160,8 +160,8 @@ Public Class FormShow
     Private Sub buildData(ByVal strFace As String)
         Dim rdrData As SqlCeDataReader
         Dim intCount As Short
-        Dim theTop As Decimal
-        Dim theBase As Decimal
+        Dim dec0 As Decimal
+        Dim dec180 As Decimal
         Dim intRDNo As Short = 1
         Dim intL As Short
 
@@ -170,11 +170,11 @@ Public Class FormShow
             intCount = 0
             Do While rdrData.Read
                 If strFace = "A" Then
-                    theTop = rdrData.Item(5)
-                    theBase = rdrData.Item(6)
+                    dec0 = rdrData.Item(5)
+                    dec180 = rdrData.Item(6)
                 Else
-                    theTop = rdrData.Item(7)
-                    theBase = rdrData.Item(8)
+                    dec0 = rdrData.Item(7)
+                    dec180 = rdrData.Item(8)
                 End If
                 ' Rows come newest date first. Rows on rDate fill the current set while intRDNo is
                 ' 1, and the previous set once it is 2. A third date ends the read.
@@ -182,7 +182,7 @@ Public Class FormShow
                     If intRDNo = 1 Then
                         ' Half the difference of the two opposed readings, scaled down by 100. For
                         ' example, 250 and -150 give (400 / 2) / 100 = 2.
-                        arThis(intCount) = ((theTop - theBase) / 2) / 100
+                        arThis(intCount) = ((dec0 - dec180) / 2) / 100
                         setDepth(rdrData.Item("ReadingNo"))
                         ' A non-empty strEnlarge sends either face into Chart1's series.
                         If strFace = "A" Or strEnlarge <> "" Then
@@ -191,7 +191,7 @@ Public Class FormShow
                             series3.Y(intCount) = setDepth(rdrData.Item("ReadingNo"))
                         End If
                     Else
-                        arPrev(intCount) = ((theTop - theBase) / 2) / 100
+                        arPrev(intCount) = ((dec0 - dec180) / 2) / 100
                         If strFace = "A" Or strEnlarge <> "" Then
                             series2.Y(intCount) = setDepth(rdrData.Item("ReadingNo"))
                         Else
@@ -214,7 +214,7 @@ Public Class FormShow
                     ' From here, rDate holds the previous reading's date, so later rows on that
                     ' date go to arPrev.
                     rDate = rdrData.GetDateTime(9)
-                    arPrev(intCount) = ((theTop - theBase) / 2) / 100
+                    arPrev(intCount) = ((dec0 - dec180) / 2) / 100
                     If strFace = "A" Or strEnlarge <> "" Then
                         series2.Y(intCount) = setDepth(rdrData.Item("ReadingNo"))
                     Else
@@ -248,17 +248,17 @@ Public Class FormShow
    End Sub
     Private Function setDepth(ByVal theRNo As Short) As Decimal
         Dim bh As Borehole
-        Dim intNo As Decimal
+        Dim decStations As Decimal
         Dim theDepth As Decimal
         ' Relies on getData having set bHoleToShow for this hole first.
         bh = bHoleToShow
         ' Number of reading positions down the hole. For example, StartDepth 20, EndDepth 0.5 and
         ' Interval 0.5 give 40. An Interval of zero throws here, before the Try.
-        intNo = (((bh.StartDepth - bh.EndDepth) / bh.Interval)) + 1
+        decStations = (((bh.StartDepth - bh.EndDepth) / bh.Interval)) + 1
         Try
             ' ReadingNo 1 maps to StartDepth and the last number maps to EndDepth. With the
             ' numbers above, 1 gives 20 and 40 gives 0.5.
-            theDepth = (((intNo - theRNo) * bh.Interval) + bh.EndDepth)
+            theDepth = (((decStations - theRNo) * bh.Interval) + bh.EndDepth)
         Catch ex As Exception
             MessageBox.Show("1 - " & ex.Message)
         End Try

@@ -129,8 +129,8 @@ Public Class FormShowOne
         Dim I As Short                     ' array members
         Dim theJ As Short                   ' iterates thru SQL
         Dim totGroups As Short
-        Dim dG0 As Decimal
-        Dim dG180 As Decimal
+        Dim dec0 As Decimal
+        Dim dec180 As Decimal
         Dim j As Short = 1                  ' looking for first and second dates
 
 
@@ -142,11 +142,11 @@ Public Class FormShowOne
             If strFace = "A" Then
                 ' These are column indexes into the getReadings select list, with 5 to 8 as A0,
                 ' A180, B0, B180 and 9 as RealDate. Reordering that list breaks them.
-                dG0 = CType(reader(5), Decimal) 'A0Reading
-                dG180 = CType(reader(6), Decimal) 'A180Reading
+                dec0 = CType(reader(5), Decimal) 'A0Reading
+                dec180 = CType(reader(6), Decimal) 'A180Reading
             Else
-                dG0 = CType(reader(7), Decimal) 'B0Reading
-                dG180 = CType(reader(8), Decimal)  'B180Reading
+                dec0 = CType(reader(7), Decimal) 'B0Reading
+                dec180 = CType(reader(8), Decimal)  'B180Reading
             End If
             ' Rows arrive newest date first, so rDate, which getData set to the latest RealDate,
             ' marks the current set; any change of RealDate means a new set has started.
@@ -154,12 +154,12 @@ Public Class FormShowOne
                 If j = 1 Then
                     ' This is half the difference of the 0 and 180 readings, scaled by 1/100. For
                     ' example, 250 and -150 give 400/2/100 = 2.
-                    arThis(I) = ((dG0 - dG180) / 2) / 100  ' calc difference
+                    arThis(I) = ((dec0 - dec180) / 2) / 100  ' calc difference
                     ' This line repeats the call below, so its result is not used.
                     setDepth(reader.Item("ReadingNo"))
                     series1.Y(I) = setDepth(reader.Item("ReadingNo")) 'yaxis is depth
                 Else
-                    arPrev(I) = ((dG0 - dG180) / 2) / 100  ' calc difference
+                    arPrev(I) = ((dec0 - dec180) / 2) / 100  ' calc difference
                     series2.Y(I) = setDepth(reader.Item("ReadingNo")) 'yaxis is depth
                 End If
                 I += 1
@@ -178,7 +178,7 @@ Public Class FormShowOne
                     ' The row that ended the current set is the first row of the previous set. It
                     ' is stored here because the loop will not return to it.
                     rDate = reader.GetDateTime(9)
-                    arPrev(I) = ((dG0 - dG180) / 2) / 100  ' calc difference
+                    arPrev(I) = ((dec0 - dec180) / 2) / 100  ' calc difference
                     series2.Y(I) = setDepth(reader.Item("ReadingNo")) 'yaxis is depth
                     I += 1                                              '   advance array ptr           
                 End If
@@ -198,15 +198,15 @@ Public Class FormShowOne
         series2.PointData.Length = totGroups + 1
     End Sub
     Private Function setDepth(ByVal theRNo As Short) As Decimal
-        Dim totGroups As Decimal
+        Dim decStations As Decimal
         Dim theDepth As Decimal
         With Me.bhole
-            totGroups = ((.StartDepth - .EndDepth) / .Interval) + 1
+            decStations = ((.StartDepth - .EndDepth) / .Interval) + 1
             Try
-                ' Reading 1 sits at StartDepth and reading totGroups sits at EndDepth. For
-                ' example, with StartDepth 20, EndDepth 0.5 and Interval 0.5, totGroups is 40,
+                ' Reading 1 sits at StartDepth and reading decStations sits at EndDepth. For
+                ' example, with StartDepth 20, EndDepth 0.5 and Interval 0.5, decStations is 40,
                 ' reading 1 gives 20 and reading 40 gives 0.5.
-                theDepth = ((totGroups - theRNo) * (.Interval)) + .EndDepth
+                theDepth = ((decStations - theRNo) * (.Interval)) + .EndDepth
             Catch ex As Exception
                 MessageBox.Show("1 - " & ex.Message)
             End Try
