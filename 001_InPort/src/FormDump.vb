@@ -1,7 +1,7 @@
 Public Class FormDump
 
 
-    Private Sub FormDump1_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormDump_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.ControlBox = False
         Me.MinimizeBox = False
         Dim i As Short, ind As Short

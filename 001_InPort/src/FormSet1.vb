@@ -5,7 +5,7 @@ Public Class FormSet1
     Private NeworAmend As Char
     Private blnSiteRead As Boolean = False
 
-    Private Sub Form3_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormSet1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.ControlBox = False
         Me.MinimizeBox = False
         mnuAdmin.Enabled = False

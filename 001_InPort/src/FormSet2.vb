@@ -24,7 +24,7 @@ Public Class FormSet2
     Dim blnLoading As Boolean = True
     Dim strborehole As String
     Dim strErrMess As String
-    Private Sub Form4_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormSet2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim bhType As New ArrayList
 
         Me.ControlBox = False

@@ -4,7 +4,7 @@ Public Class FormUse1
     Dim iTimes As Short = 0
     Friend iAmax, iAmin, iBmax, iBmin As Short
     Private f As System.IO.StreamWriter
-    Private Sub Form5_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormUse1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Me.ControlBox = False
         Me.MinimizeBox = False

@@ -51,7 +51,7 @@ Public Class FormUse2
 
     End Sub
 
-    Private Sub Form6_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormUse2_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.ControlBox = False
         Me.MinimizeBox = False
 
