@@ -251,17 +251,17 @@ Module DataRoutines
             sqlText(MiscRoutines.strSiteCode) & "' and BoreholeNo = '" & sqlText(strHole) & "' "
         drCE = readData(commString)
         drCE.Read()
-        Dim lastDate As String
+        Dim strLatest As String
         Try
             ' max() gives NULL when the borehole has no readings. The failed conversion is caught
             ' and "" is returned.
-            lastDate = CStr(drCE.Item(0))
+            strLatest = CStr(drCE.Item(0))
         Catch ex As Exception
-            lastDate = ""
+            strLatest = ""
         End Try
 
         drCE.Close()
-        getLatestReadingDate = lastDate
+        getLatestReadingDate = strLatest
 
 
     End Function

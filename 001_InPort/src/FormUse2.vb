@@ -569,15 +569,15 @@ Public Class FormUse2
         Dim blnFirst As Boolean = True
         Dim drBackups As SqlCeDataReader
         Dim iFirstRec As Short
-        Dim strES As String
+        Dim strSQL As String
         Dim rBU As Reading
         Dim i As Short
         Dim fStart, fEnd, fStep, f As Single
 
         ' Single quotes in the key values are doubled so they stay inside the SQL string literals.
-        strES = "select * from ReadingBackup where sitecode='" & _
+        strSQL = "select * from ReadingBackup where sitecode='" & _
                 Replace(strSiteCode, "'", "''") & "' and BoreholeNo='" & Replace(strCurrentHole, "'", "''") & "'"
-        drBackups = readData(strES)
+        drBackups = readData(strSQL)
         alReadings.Clear()
 
         Do While drBackups.Read

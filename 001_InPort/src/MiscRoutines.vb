@@ -406,11 +406,11 @@ Module MiscRoutines
     Friend Sub wait(ByVal waitTime As Double)
         'this functino is a ridigdly controlled wait processing of form events
         'made necessary by the awkward way multiple forms get processed in a wince app
-        Dim ending, totaltime As Date
-        ending = Now
+        Dim started, current As Date
+        started = Now
         Do
-            totaltime = Now
-        Loop Until DateDiff(DateInterval.Second, ending, totaltime) > waitTime
+            current = Now
+        Loop Until DateDiff(DateInterval.Second, started, current) > waitTime
 
     End Sub
     ''' <summary>
