@@ -37,7 +37,7 @@ Module DataRoutines
         objCmd.CommandText = commString
         Try
             ' The returned count is from this first statement only.
-            iRecords = CInt(objCmd.ExecuteNonQuery)
+            iRecords = objCmd.ExecuteNonQuery
             ' Precondition: commString has at least 11 characters, or Substring throws. After any
             ' "alter table", probe cProbe is stamped in Calibration. An existing row gets
             ' LastCalMessage set to now. Otherwise a placeholder row with operator XX, zero
@@ -320,21 +320,21 @@ Module DataRoutines
         Try
             ' "N" inserts a new borehole with ReadOK 'Y' and CurrentDir 0. Anything else updates
             ' it and leaves ReadOK and CurrentDir unchanged.
-            If CStr(NorA) = "N" Then
+            If NorA = "N" Then
                 strComm = "insert into Borehole (SiteCode,BoreholeNo, StartDepth,EndDepth,Interval,A0Dir,Units,Operator,Type,ReadOK,CurrentDir) values ('" & sqlText(MiscRoutines.strSiteCode) & _
         "','" & sqlText(B_no) & _
         "','" & sqlText(strStart) & _
         "','" & sqlText(strEnd) & _
         "','" & sqlText(strInt) & _
         "','" & sqlText(strA0Dir) & _
-        "','" & sqlText(CStr(chUnits)) & _
+        "','" & sqlText(chUnits) & _
         "','" & sqlText(MiscRoutines.strOperator) & "' , '" & sqlText(strType) & "','Y',0)"
             Else
                 strComm = "Update Borehole set StartDepth = '" & sqlText(strStart) & _
                       "', EndDepth = '" & sqlText(strEnd) & _
                       "', Interval = '" & sqlText(strInt) & _
                       "', A0Dir = '" & sqlText(strA0Dir) & _
-                      "', Units = '" & sqlText(CStr(chUnits)) & _
+                      "', Units = '" & sqlText(chUnits) & _
                       "', Operator = '" & sqlText(MiscRoutines.strOperator) & "' " & _
                       ",Type = '" & sqlText(strType) & _
                       "' where BoreholeNo = '" & sqlText(B_no) & _
@@ -486,7 +486,7 @@ Module DataRoutines
         Dim commString As String
         ' ReadOK decides whether downloadReadings exports the borehole. Errors are shown, not
         ' thrown.
-        commString = "Update Borehole set ReadOK = '" & sqlText(CStr(chStatus)) & "',currentDir=" & dir & " where BoreholeNo = '" & _
+        commString = "Update Borehole set ReadOK = '" & sqlText(chStatus) & "',currentDir=" & dir & " where BoreholeNo = '" & _
          sqlText(B_no) & "' and SiteCode = '" & sqlText(MiscRoutines.strSiteCode) & "'"
         Try
             commExec(commString)

@@ -10,9 +10,6 @@ Public Class Form1
 
         labVersion.Text = "Version " & aVersion
 
-        Dim resMgr As Resources.ResourceManager
-        resMgr = New Resources.ResourceManager("In_Port.Strings", System.Reflection.Assembly.GetExecutingAssembly())
-
         ControlBox = False
         MinimizeBox = False
 

@@ -183,7 +183,6 @@ Public Class FormShow
                         ' Half the difference of the two opposed readings, scaled down by 100. For
                         ' example, 250 and -150 give (400 / 2) / 100 = 2.
                         arThis(intCount) = ((dec0 - dec180) / 2) / 100
-                        setDepth(rdrData.Item("ReadingNo"))
                         ' A non-empty strEnlarge sends either face into Chart1's series.
                         If strFace = "A" Or strEnlarge <> "" Then
                             series1.Y(intCount) = setDepth(rdrData.Item("ReadingNo"))
@@ -293,13 +292,11 @@ Public Class FormShow
     End Function
     Friend Function getReadings(ByVal strHole As String) As SqlCeDataReader
         Dim theComm As String
-        Dim rdrReadings As SqlCeDataReader
 
         ' The ordering by newest date, then ReadingNo descending, is what buildData's date
         ' grouping depends on.
         theComm = "select ProbeNo,ReadingNo,Temperature,ReadingDate,Operator,A0Reading,A180Reading,B0Reading,B180Reading,RealDate from Reading where SiteCode = '" & Replace(strSiteCode, "'", "''") & "' and BoreholeNo = '" & Replace(strHole, "'", "''") & "' order by RealDate desc,ReadingNo Desc"
-        rdrReadings = readData(theComm)
-        Return rdrReadings
+        Return readData(theComm)
     End Function
 
 

@@ -31,7 +31,7 @@ Public Class FormShowOne
     End Sub
     Private Sub FormShowOne_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Chart1 = New C1Chart()
-        Chart1.BackColor = System.Drawing.Color.FromArgb(CType((173), Integer), CType((216), Integer), CType((230), Integer))
+        Chart1.BackColor = System.Drawing.Color.FromArgb(173, 216, 230)
         Chart1.Location = New System.Drawing.Point(16, 24)
         Chart1.PropBag = "<?xml version=""1.0""?><Chart2DPropBag Version=""""><StyleCollection>" & _
             "<NamedStyle Name=""PlotArea"" ParentName=""Area"" StyleData=""Border=1,-16777216,1;"" />" & _
@@ -155,8 +155,6 @@ Public Class FormShowOne
                     ' This is half the difference of the 0 and 180 readings, scaled by 1/100. For
                     ' example, 250 and -150 give 400/2/100 = 2.
                     arThis(I) = ((dec0 - dec180) / 2) / 100  ' calc difference
-                    ' This line repeats the call below, so its result is not used.
-                    setDepth(reader.Item("ReadingNo"))
                     series1.Y(I) = setDepth(reader.Item("ReadingNo")) 'yaxis is depth
                 Else
                     arPrev(I) = ((dec0 - dec180) / 2) / 100  ' calc difference
@@ -243,8 +241,7 @@ Public Class FormShowOne
                         CType(results.Item("Units"), Char), CType(results.Item("Type"), String), _
                         CType(results.Item("Operator"), String))
         results.Close()
-        results = getReadings(Me.strHole)
-        Return results
+        Return getReadings(Me.strHole)
     End Function
     'Return a data reader for strhole - for all readdates 
     '

@@ -97,7 +97,7 @@ Public Class FormUse1
                 Throw New Exception("Error in database - problem checking cal date.")
             End If
         End Try
-        strQuery = "select CalDate,LastCalMessage from Calibration where ProbeNo=" & CInt(cProbe)
+        strQuery = "select CalDate,LastCalMessage from Calibration where ProbeNo=" & cProbe
         dr = readData(strQuery)
         dr.Read()
         dtCalDate = dr.GetDateTime(0)
@@ -115,7 +115,7 @@ Public Class FormUse1
                     ' No is the default button. This branch never updates LastCalMessage, so
                     ' declining asks again at the next check.
                     If MessageBox.Show(resMgr.GetString("Caldate") & "Do you want to renew your calibration?", "", MessageBoxButtons.YesNo, MessageBoxIcon.Question, MessageBoxDefaultButton.Button2) = DialogResult.Yes Then
-                        strQuery = "Update calibration set caldate=getdate() where ProbeNo=" & CInt(cProbe)
+                        strQuery = "Update calibration set caldate=getdate() where ProbeNo=" & cProbe
                         commExec(strQuery)
                     End If
                 Else

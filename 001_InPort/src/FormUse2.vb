@@ -638,7 +638,7 @@ Public Class FormUse2
             'back up to second last one
             rBU = alReadings.Item(iFirstRec)
             ' Reading n sits at depth decStart - (n - 1) × interval.
-            decCurrentDepth = decStart - (CType(rBU.SeqNo - 1, Decimal) * decInterval)
+            decCurrentDepth = decStart - ((rBU.SeqNo - 1) * decInterval)
             iCurrentReading = rBU.SeqNo
             radA180.Checked = True
             labDir.Text = "(A180 dir)"
@@ -664,7 +664,7 @@ Public Class FormUse2
 
     Private Function average(ByVal iHigh As Short, ByVal iLow As Short) As Double
 
-        average = ((iHigh + iLow) / 2).ToString
+        average = (iHigh + iLow) / 2
 
     End Function
 
@@ -679,23 +679,16 @@ Public Class FormUse2
     ''' </summary>
     Private Function ACrossAxis(ByVal aVolts As Double, ByVal bVolts As Double) As Double
 
-        Dim dblAReading, dblA As Double
+        Dim dblA As Double
         dblA = AC0 + (AC1 * bVolts) + (AC2 * bVolts ^ 2) + (AC3 * bVolts ^ 3) + (AC4 * bVolts ^ 4) + (AC5 * bVolts ^ 5)
-        dblAReading = aVolts - dblA
-
-
-
-        Return dblAReading
+        Return aVolts - dblA
     End Function
 
     Private Function BCrossAxis(ByVal bVolts As Double, ByVal aVolts As Double) As Double
 
-        Dim dblBReading, dblB As Double
+        Dim dblB As Double
         dblB = BC0 + (BC1 * aVolts) + (BC2 * aVolts ^ 2) + (BC3 * aVolts ^ 3) + (BC4 * aVolts ^ 4) + (BC5 * aVolts ^ 5)
-        dblBReading = bVolts - dblB
-
-
-        Return dblBReading
+        Return bVolts - dblB
     End Function
 
     ''' <summary>
@@ -704,10 +697,9 @@ Public Class FormUse2
     ''' </summary>
     Private Function dummyCrossAxis(ByVal aVolts As Double) As Double
 
-        Dim dblAReading, dblA As Double
+        Dim dblA As Double
         dblA = dummyCoeff + (AC1 * dummyVolt) + (AC2 * dummyVolt ^ 2) + (AC3 * dummyVolt ^ 3) + (AC4 * dummyVolt ^ 4) + (AC5 * dummyVolt ^ 5)
-        dblAReading = aVolts - dblA
-        Return dblAReading
+        Return aVolts - dblA
 
     End Function
 
@@ -716,19 +708,13 @@ Public Class FormUse2
     ''' </summary>
     Private Function applyAPolynomial(ByVal dblValue As Double) As Double
 
-        Dim dblP As Double
-
-        dblP = AP0 + (AP1 * dblValue) + (AP2 * dblValue ^ 2) + (AP3 * dblValue ^ 3) + (AP4 * dblValue ^ 4) + (AP5 * dblValue ^ 5)
-        Return dblP
+        Return AP0 + (AP1 * dblValue) + (AP2 * dblValue ^ 2) + (AP3 * dblValue ^ 3) + (AP4 * dblValue ^ 4) + (AP5 * dblValue ^ 5)
 
     End Function
 
     Private Function applyBPolynomial(ByVal dblValue As Double) As Double
 
-        Dim dblP As Double
-
-        dblP = BP0 + (BP1 * dblValue) + (BP2 * dblValue ^ 2) + (BP3 * dblValue ^ 3) + (BP4 * dblValue ^ 4) + (BP5 * dblValue ^ 5)
-        Return dblP
+        Return BP0 + (BP1 * dblValue) + (BP2 * dblValue ^ 2) + (BP3 * dblValue ^ 3) + (BP4 * dblValue ^ 4) + (BP5 * dblValue ^ 5)
 
     End Function
 
