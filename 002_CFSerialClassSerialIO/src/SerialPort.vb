@@ -119,11 +119,8 @@ Public Class SerialPort
     Private m_DataBits As Byte = 8
     Private m_StopBits As Byte = StopbitValue.STOPBITS_1
     Private m_BaudRate As Int32 = RATE_9600
-    ''' <summary>
-    ''' FINX is &amp;H200, so both queue sizes start at 512 bytes.
-    ''' </summary>
-    Private m_TXBufferSize As Int32 = FINX
-    Private m_RXBufferSize As Int32 = FINX
+    Private m_TXBufferSize As Int32 = 512
+    Private m_RXBufferSize As Int32 = 512
     Private m_Timeout As Int32 = 100
     Private m_RxBuffer As Byte()
     Private m_EnableOnComm As Boolean
@@ -445,7 +442,6 @@ Public Class SerialPort
     ''' </summary>
     Public Function InputArray() As Byte()
         Dim iBuffer() As Byte
-        Dim iArray() As Byte
 
         If Not m_RxBuffer Is Nothing Then
             Monitor.Enter(m_RxLock)
@@ -455,10 +451,9 @@ Public Class SerialPort
             '   Kill rxBuffer
             m_RxBuffer = Nothing
             Monitor.Exit(m_RxLock)
-            iArray = iBuffer
         End If
 
-        Return iArray
+        Return iBuffer
     End Function
 
     ''' <summary>
@@ -540,10 +535,8 @@ Public Class SerialPort
 
         '   If serial port open
         If m_Handle <> INVALID_HANDLE_VALUE Then
-            Dim bytToWrite(Value.Length - 1) As Byte
             '   Convert String to byte()
-            bytToWrite = objStr.GetBytes(Value)
-            Output(bytToWrite)
+            Output(objStr.GetBytes(Value))
         End If
     End Sub
 
